@@ -1,7 +1,8 @@
 ' Stand-in for the instrument's serial bootloader, for runs and tests on machines without one.
 ' It reads the port's bytes on its standard input and answers on its standard output, as
-' FormMain and SW22Programmer expect. Its flash is a map from address to byte; after a write,
-' "END  " saves the programmed bytes, in address order, to the file named by the first argument.
+' FormMain and SW22Programmer expect. Its flash is a map from address to byte; "END  " saves the
+' bytes programmed since the last "PROGR", in address order, to the file named by the first
+' argument.
 Module Bootloader
 
     Const ACK As Byte = 6, NAK As Byte = 21
@@ -11,7 +12,8 @@ Module Bootloader
     Const QuietMs As Integer = 100
 
     ReadOnly received As New Concurrent.BlockingCollection(Of Integer)
-    ReadOnly flash As New SortedDictionary(Of Long, Byte)
+    ReadOnly flash As New Dictionary(Of Long, Byte)
+    ReadOnly programmed As New SortedSet(Of Long)
     ReadOnly output As IO.Stream = Console.OpenStandardOutput()
     Dim verifying As Boolean
     ''' <summary>
@@ -70,10 +72,11 @@ Module Bootloader
                 Reply(ACK)
             Case "PROGR", "VERIF"
                 verifying = (line = "VERIF")
+                If Not verifying Then programmed.Clear()
                 upperAddress = 0
                 Reply(ACK)
             Case "END  "
-                If Not verifying Then IO.File.WriteAllBytes(imageFile, flash.Values.ToArray())
+                IO.File.WriteAllBytes(imageFile, programmed.Select(Function(address) flash(address)).ToArray())
                 Reply(ACK)
             Case Else
                 If line.StartsWith("S") OrElse line.StartsWith(":") Then
@@ -99,7 +102,7 @@ Module Bootloader
         Catch ex As FormatException
             Return False
         End Try
-        If bytes.Count < 5 Then Return False
+        If bytes.Count < 4 Then Return False
 
         If line(0) = "S" Then
             ' S<type> count address data checksum: the count covers address, data and checksum,
@@ -152,6 +155,7 @@ Module Bootloader
                 If Not flash.TryGetValue(address, stored) OrElse stored <> b Then Return False
             Else
                 flash(address) = b
+                programmed.Add(address)
             End If
             address += 1
         Next
