@@ -10,15 +10,13 @@ Module Firmware
     End Function
 
     Function Save(ByVal name As String, ByVal content As String) As String
-        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "FlashProgrammer.Tests")
-        IO.Directory.CreateDirectory(folder)
-        Dim file = IO.Path.Combine(folder, name)
-        IO.File.WriteAllText(file, content)
-        Return file
+        Return SaveBinary(name, Text.Encoding.ASCII.GetBytes(content))
     End Function
 
     Function SaveBinary(ByVal name As String, ByVal bytes As Byte()) As String
-        Dim file = Save(name, "")
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "FlashProgrammer.Tests")
+        IO.Directory.CreateDirectory(folder)
+        Dim file = IO.Path.Combine(folder, name)
         IO.File.WriteAllBytes(file, bytes)
         Return file
     End Function
