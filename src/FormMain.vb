@@ -1121,8 +1121,9 @@ NextLine:
                                 If timeoutComPort > 0 Then
                                     ' The error codes in this routine are 01 for a "#" reply, 02
                                     ' for any other reply, 03 for no reply in time, 04 for a
-                                    ' closed port and 05 for an exception. A line fails after
-                                    ' eleven retries, which is twelve sends in all.
+                                    ' closed port, 05 for an exception and 06 for a line too
+                                    ' long to send. A line fails after eleven retries, which is
+                                    ' twelve sends in all.
                                     If Asc(Mid(Str_ok, 1, 1)) = 35 Then                 ' Se l'ultimo pacchetto è errato
                                         If tentativi > 10 Then
                                             If Not verify Then
@@ -1186,6 +1187,14 @@ NextLine:
                             Return False : Exit Function
                         End Try
                     Loop
+                Else
+                    ' A line of 126 characters or more is not sent: the job fails rather than skip it.
+                    If Not verify Then
+                        LblStatus.Text = "Err. 06... " & strToLang("Programmazione fallita... ")
+                    Else
+                        LblStatus.Text = "Err. 06... " & strToLang("Verifica firmware fallita... ")
+                    End If
+                    Return False : Exit Function
                 End If
 
             Loop

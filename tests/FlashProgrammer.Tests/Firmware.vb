@@ -22,14 +22,14 @@ Module Firmware
     End Function
 
     ''' <summary>
-    ''' S1 (type "1", 16-bit addresses) or S3 (type "3", 32-bit) records of 32 bytes from address
-    ''' &H1000, between an S0 header and the S9 or S7 end record.
+    ''' S1 (type "1", 16-bit addresses) or S3 (type "3", 32-bit) records of 32 bytes (or perRecord)
+    ''' from address &H1000, between an S0 header and the S9 or S7 end record.
     ''' </summary>
-    Function SRecords(ByVal bytes As Byte(), ByVal type As Char) As String
+    Function SRecords(ByVal bytes As Byte(), ByVal type As Char, Optional ByVal perRecord As Integer = 32) As String
         Dim addressLength = If(type = "1"c, 2, 4)
         Dim lines As New List(Of String) From {SRecord("0", 2, 0, {72, 68, 82})}
-        For i = 0 To bytes.Length - 1 Step 32
-            lines.Add(SRecord(type, addressLength, &H1000 + i, bytes.Skip(i).Take(32)))
+        For i = 0 To bytes.Length - 1 Step perRecord
+            lines.Add(SRecord(type, addressLength, &H1000 + i, bytes.Skip(i).Take(perRecord)))
         Next
         lines.Add(SRecord(If(type = "1"c, "9", "7"), addressLength, &H1000, {}))
         Return String.Join(vbCrLf, lines) & vbCrLf

@@ -71,12 +71,18 @@ Public Class ProgrammingTests
     End Sub
 
     <Fact>
-    Public Sub Program_LineWithAWrongChecksum_Fails()
+    Public Sub Program_LineWithAWrongChecksumOrTooLong_Fails()
         Dim form = Start()
         Choose(form, Save("spoilt.S37", Spoil(SRecords(Data(15), "3"c), 5)))
         form.BtnProgram.PerformClick()
         Assert.Equal("Aborted operation...", form.LblStatus.Text)
         Assert.Equal("Err. 01... Programming failed...", form.LblNoSwitchOff.Text)
+
+        ' Records of 60 bytes make lines of 134 characters, more than a line may hold
+        Choose(form, Save("long.S37", SRecords(Data(15, 120), "3"c, 60)))
+        form.BtnProgram.PerformClick()
+        Assert.Equal("Aborted operation...", form.LblStatus.Text)
+        Assert.Equal("Err. 06... Programming failed...", form.LblNoSwitchOff.Text)
         form.Close()
     End Sub
 
