@@ -1039,6 +1039,8 @@ NextLine:
                 Dim str As String = Nothing
                 Dim chars = parser.ReadLine.ToCharArray
                 Dim cont As Integer = 0 : Dim c As Char
+                ' A blank line holds no record: it is skipped before the loop below reads from it.
+                If chars.Length = 0 Then Continue Do
 
                 ' Ricostruisce la ROM
                 If Len(New String(chars)) < 126 Then
