@@ -641,8 +641,9 @@ EndFunc:
         Catch ex As Exception
             MsgBox(strToLang("Programmazione fallita... ") & ex.Message)
             ' After an unexpected exception the form is closed. Any error while closing is
-            ' ignored.
+            ' ignored, and a form that stays open is reset.
             Try : portStream.Close() : Me.Close() : Catch : End Try
+            If programming Then EndComunication(strToLang("Programmazione fallita... "), True)
         End Try
     End Sub
 
@@ -695,6 +696,7 @@ EndFunc:
         Catch ex As Exception
             MsgBox(strToLang("Verifica firmware fallita... ") & ex.Message)
             Try : portStream.Close() : Me.Close() : Catch : End Try
+            If programming Then EndComunication(strToLang("Verifica firmware fallita... "), True)
         End Try
     End Sub
 
@@ -794,6 +796,7 @@ EndFunc:
         Catch ex As Exception
             MsgBox(strToLang("Programmazione fallita... ") & ex.Message)
             Try : portStream.Close() : Me.Close() : Catch : End Try
+            If programming Then EndComunication(strToLang("Programmazione fallita... "), True)
         End Try
     End Sub
 
