@@ -166,7 +166,7 @@ Public Class FormMain
                     If sFile.ToUpper.Contains(".S37") Or sFile.ToUpper.Contains(".S19") Or sFile.ToUpper.Contains(".BIN") OrElse
                        sFile.ToUpper.Contains(".HEX") Or sFile.ToUpper.Contains(".SW2") OrElse
                        sFile.ToUpper.Contains(".LA6") Or sFile.ToUpper.Contains(".LA7") Or sFile.ToUpper.Contains(".LA8") Or sFile.ToUpper.Contains(".LA9") OrElse
-                       sFile.ToUpper.Contains(".KAL") OrElse
+                       sFile.ToUpper.Contains(".KAL") Or sFile.ToUpper.Contains(".A90") OrElse
                        sFile.ToUpper.Contains(".LA688") OrElse
                        sFile.ToUpper.Contains(".LA715") Then
 
