@@ -1673,11 +1673,12 @@ EndTx:
     Private Sub BarValue(ByVal value As Double)
         ' val is the share of programSize in percent with 2 decimals. For example, 512 of 2048
         ' gives 25, so the columns are 25/75. Values outside 0 to 100 leave the bar unchanged.
+        ' An empty file (programSize 0) gives NaN or infinity, which also leave it unchanged.
         Dim val As Single = Math.Round(value * 100 / programSize, 2)
-        Dim round As Integer = Math.Round(Math.Round(CDbl(val), 0))
         TlpBar.ColumnStyles(0).SizeType = SizeType.Percent
         TlpBar.ColumnStyles(1).SizeType = SizeType.Percent
         If val >= 0 And val <= 100 Then
+            Dim round As Integer = Math.Round(Math.Round(CDbl(val), 0))
             LblPercent.Text = round & strToLang("% Completato")
             TlpBar.ColumnStyles(1).Width = 100 - val
             TlpBar.ColumnStyles(0).Width = val

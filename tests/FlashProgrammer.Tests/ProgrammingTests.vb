@@ -43,6 +43,25 @@ Public Class ProgrammingTests
     End Sub
 
     <Fact>
+    Public Sub Program_EmptyPagedFirmware_CannotStart()
+        Dim form = Start()
+        Choose(form, SaveBinary("empty.BIN", {}))
+        ' A message box would wait for its user: it is closed so that the job ends
+        Dim boxes As New Timer With {.Interval = 100}
+        AddHandler boxes.Tick, Sub()
+                                   For Each box In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType.Name = "MessageBoxForm").ToList()
+                                       box.Close()
+                                   Next
+                               End Sub
+        boxes.Start()
+        form.BtnProgram.PerformClick()
+        boxes.Stop()
+        Assert.Equal("Aborted operation...", form.LblStatus.Text)
+        Assert.Equal("Unable to start procedure!", form.LblNoSwitchOff.Text)
+        form.Close()
+    End Sub
+
+    <Fact>
     Public Sub Verify_PassesForTheProgrammedFirmware_AndFailsForAnother()
         Dim form = Start()
         Choose(form, SaveBinary("verify.BIN", Data(12)))
