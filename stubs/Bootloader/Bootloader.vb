@@ -80,6 +80,9 @@ Module Bootloader
                 Reply(ACK)
             Case Else
                 If line.StartsWith("S") OrElse line.StartsWith(":") Then
+                    ' A line takes about 87 microseconds a character to arrive at 115200 baud, which the
+                    ' pseudo-terminal doesn't take: the reply waits as long, as on a real port.
+                    Threading.Thread.Sleep(line.Length \ 11)
                     ' A text line is answered with three bytes: ACK CR LF, or "#" CR LF
                     Reply(If(TextLine(line), ACK, AscW("#")), 13, 10)
                 Else
