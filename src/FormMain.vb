@@ -843,23 +843,23 @@ EndFunc:
                     Loop Until receive = Chr(21) Or timeoutComPort <= 0
 
                 Catch ex As Exception
-                    Return False : Exit Function
+                    Return False
                 End Try
 
                 ' Uscita per riconoscimento
                 If timeoutComPort > 0 And receive = Chr(21) Then
-                    Return True : Exit Function
+                    Return True
                 End If
 
                 ' Nessuna risposta
                 If tentativi > 1 Then
-                    Return False : Exit Function
+                    Return False
                 Else
                     tentativi += 1
                 End If
             Else
                 If tentativi > 2 Then
-                    Return False : Exit Function
+                    Return False
                 Else
                     tentativi += 1
                     If Not PortSerial.IsOpen Then PortSerial.Open()
@@ -907,23 +907,23 @@ EndFunc:
                     Loop Until receive = Chr(6) Or timeoutComPort <= 0
 
                 Catch ex As Exception
-                    Return False : Exit Function
+                    Return False
                 End Try
 
                 ' Uscita per riconoscimento
                 If timeoutComPort > 0 And receive = Chr(6) Then
-                    Return True : Exit Function
+                    Return True
                 End If
 
                 ' Nessuna risposta
                 If tentativi > 1 Then
-                    Return False : Exit Function
+                    Return False
                 Else
                     tentativi += 1
                 End If
             Else
                 If tentativi > 10 Then
-                    Return False : Exit Function
+                    Return False
                 Else
                     tentativi += 1
                     If Not PortSerial.IsOpen Then PortSerial.Open()
@@ -978,17 +978,17 @@ EndFunc:
                 End Try
 
                 ' Uscita per riconoscimento
-                If timeoutComPort > 0 Then Return True : Exit Function
+                If timeoutComPort > 0 Then Return True
 
                 ' Nessuna risposta
                 If tentativi > 5 Then
-                    Return False : Exit Function
+                    Return False
                 Else
                     tentativi += 1
                 End If
             Else
                 If tentativi > 5 Then
-                    Return False : Exit Function
+                    Return False
                 Else
                     tentativi += 1
                     If Not PortSerial.IsOpen Then PortSerial.Open()
@@ -1011,7 +1011,6 @@ EndFunc:
            File.ToUpper.EndsWith(".KAL") Then
 
             Return Programmazione_715(PortSerial, Tempo, File)
-            Exit Function
 
         End If
 
@@ -1140,7 +1139,7 @@ NextLine:
                                             Else
                                                 LblStatus.Text = "Err. 01... " & strToLang("Verifica firmware fallita... ")
                                             End If
-                                            Return False : Exit Function
+                                            Return False
                                         Else : timeoutTryAgain = 5 : tentativi += 1 : Continue Do
                                         End If
                                     ElseIf Asc(Mid(Str_ok, 1, 1)) = 6 Then              ' Se l'ultimo pacchetto è confermato
@@ -1152,7 +1151,7 @@ NextLine:
                                             Else
                                                 LblStatus.Text = "Err. 02... " & strToLang("Verifica firmware fallita... ")
                                             End If
-                                            Return False : Exit Function
+                                            Return False
                                         Else : timeoutTryAgain = 5 : tentativi += 1 : Continue Do
                                         End If
                                     End If
@@ -1164,7 +1163,7 @@ NextLine:
                                         Else
                                             LblStatus.Text = "Err. 03... " & strToLang("Verifica firmware fallita... ")
                                         End If
-                                        Return False : Exit Function
+                                        Return False
                                     Else : timeoutTryAgain = 5 : tentativi += 1 : Continue Do
                                     End If
                                 End If
@@ -1176,7 +1175,7 @@ NextLine:
                                     Else
                                         LblStatus.Text = "Err. 04... " & strToLang("Verifica firmware fallita... ")
                                     End If
-                                    Return False : Exit Function
+                                    Return False
                                 Else : timeoutTryAgain = 5 : tentativi += 1
                                     If Not PortSerial.IsOpen Then PortSerial.Open()
                                     Continue Do
@@ -1189,7 +1188,7 @@ NextLine:
                             Else
                                 LblStatus.Text = "Err. 05... " & strToLang("Verifica firmware fallita... ")
                             End If
-                            Return False : Exit Function
+                            Return False
                         End Try
                     Loop
                 Else
@@ -1199,7 +1198,7 @@ NextLine:
                     Else
                         LblStatus.Text = "Err. 06... " & strToLang("Verifica firmware fallita... ")
                     End If
-                    Return False : Exit Function
+                    Return False
                 End If
 
             Loop
@@ -1256,7 +1255,7 @@ NextPag:
             Next
         Catch ex As Exception
             LblStatus.Text = strToLang("Impossibile avviare la procedura!")
-            Return False : Exit Function
+            Return False
         End Try
 
         ' Checksum
@@ -1342,7 +1341,7 @@ NextPag:
                                 Else
                                     LblStatus.Text = "Err. 01... " & strToLang("Verifica firmware fallita... ")
                                 End If
-                                Return False : Exit Function
+                                Return False
                             Else : timeoutTryAgain = 5 : tentativi += 1 : Continue Do
                             End If
 
@@ -1355,7 +1354,7 @@ NextPag:
                                 Else
                                     LblStatus.Text = "Err. 02... " & strToLang("Verifica firmware fallita... ")
                                 End If
-                                Return False : Exit Function
+                                Return False
                             Else : timeoutTryAgain = 10 : tentativi += 1 : Continue Do
                             End If
 
@@ -1378,7 +1377,7 @@ NextPag:
                                 Else
                                     LblStatus.Text = "Err. 03... " & strToLang("Verifica firmware fallita... ")
                                 End If
-                                Return False : Exit Function
+                                Return False
                             Else : timeoutTryAgain = 5 : tentativi += 1 : Continue Do
                             End If
                         End If
@@ -1392,7 +1391,7 @@ NextPag:
                             Else
                                 LblStatus.Text = "Err. 04... " & strToLang("Verifica firmware fallita... ")
                             End If
-                            Return False : Exit Function
+                            Return False
                         Else : timeoutTryAgain = 5 : tentativi += 1 : Continue Do
                         End If
                     End If
@@ -1404,7 +1403,7 @@ NextPag:
                         Else
                             LblStatus.Text = "Err. 05... " & strToLang("Verifica firmware fallita... ")
                         End If
-                        Return False : Exit Function
+                        Return False
                     Else : timeoutTryAgain = 5 : tentativi += 1
                         If Not PortSerial.IsOpen Then PortSerial.Open()
                         Continue Do
@@ -1418,7 +1417,7 @@ EndTx:
                 Else
                     LblStatus.Text = "Err. 06... " & strToLang("Verifica firmware fallita... ")
                 End If
-                Return False : Exit Function
+                Return False
             End Try
             Exit Do
         Loop Until False
@@ -1471,21 +1470,21 @@ EndTx:
 
                     ' Uscita per riconoscimento
                     If timeoutComPort > 0 Then
-                        Return True : Exit Function
+                        Return True
                     End If
 
                     ' Nessuna risposta
-                    If tentativi > 5 Then : Return False : Exit Function
+                    If tentativi > 5 Then : Return False
                     Else : tentativi += 1
                     End If
                 Else
-                    If tentativi > 5 Then : Return False : Exit Function
+                    If tentativi > 5 Then : Return False
                     Else : tentativi += 1
                         If Not PortSerial.IsOpen Then PortSerial.Open()
                     End If
                 End If
             Catch ex As Exception
-                Return False : Exit Function
+                Return False
             End Try
         Loop Until False
 
@@ -1537,18 +1536,18 @@ EndTx:
 
                 ' Uscita per riconoscimento
                 If timeoutComPort > 0 Then
-                    Return True : Exit Function
+                    Return True
                 End If
 
                 ' Nessuna risposta
                 If tentativi > 5 Then
-                    Return False : Exit Function
+                    Return False
                 Else
                     tentativi += 1
                 End If
             Else
                 If tentativi > 5 Then
-                    Return False : Exit Function
+                    Return False
                 Else
                     tentativi += 1
                     If Not PortSerial.IsOpen Then PortSerial.Open()
