@@ -865,7 +865,7 @@ EndFunc:
                     If Not PortSerial.IsOpen Then PortSerial.Open()
                 End If
             End If
-        Loop Until False
+        Loop
 
     End Function
 
@@ -929,7 +929,7 @@ EndFunc:
                     If Not PortSerial.IsOpen Then PortSerial.Open()
                 End If
             End If
-        Loop Until False
+        Loop
 
     End Function
 
@@ -994,7 +994,7 @@ EndFunc:
                     If Not PortSerial.IsOpen Then PortSerial.Open()
                 End If
             End If
-        Loop Until False
+        Loop
 
     End Function
 
@@ -1420,7 +1420,7 @@ EndTx:
                 Return False
             End Try
             Exit Do
-        Loop Until False
+        Loop
 
         Return True
 
@@ -1486,7 +1486,7 @@ EndTx:
             Catch ex As Exception
                 Return False
             End Try
-        Loop Until False
+        Loop
 
     End Function
 
@@ -1553,7 +1553,7 @@ EndTx:
                     If Not PortSerial.IsOpen Then PortSerial.Open()
                 End If
             End If
-        Loop Until False
+        Loop
 
     End Function
 
