@@ -122,17 +122,16 @@ Public Class FormMain
             LblPercent.Visible = False
             LblMemoryAddress.Text = String.Empty
 
-            Dim portSerial = SerialPort1
-            If portSerial.IsOpen Then portSerial.Close()
-            portSerial.PortName = "COM1"
-            portSerial.BaudRate = 115200
-            portSerial.DataBits = 8
-            portSerial.Parity = Parity.None
-            portSerial.StopBits = StopBits.One
-            portSerial.Handshake = Handshake.None
+            If SerialPort1.IsOpen Then SerialPort1.Close()
+            SerialPort1.PortName = "COM1"
+            SerialPort1.BaudRate = 115200
+            SerialPort1.DataBits = 8
+            SerialPort1.Parity = Parity.None
+            SerialPort1.StopBits = StopBits.One
+            SerialPort1.Handshake = Handshake.None
             ' Strings written to the port go through code page 1252, which the binary page packets
             ' rely on.
-            portSerial.Encoding = System.Text.Encoding.GetEncoding(1252)   ' ANSI
+            SerialPort1.Encoding = System.Text.Encoding.GetEncoding(1252)   ' ANSI
         Catch ex As Exception
         End Try
     End Sub
@@ -1021,9 +1020,6 @@ EndFunc:
         ' about 0.2 s at any other rate. The baud rate is the one left on the port by Connected.
         If PortSerial.BaudRate = 9600 Then baud = 5 Else baud = 2
 
-        ' Programmazione
-        Dim strFile As String = File
-
         ' Lunghezza file
         Dim content = My.Computer.FileSystem.ReadAllText(File)
         ' programSize counts every character of the text file, line ends included. Adding the line
@@ -1032,7 +1028,7 @@ EndFunc:
         Dim progress As Integer = 0
 
         ' Lettura seriale
-        Using parser As New FileIO.TextFieldParser(strFile)
+        Using parser As New FileIO.TextFieldParser(File)
 
             ' Legge il file seriale(sono righe a 126 + 2 caratteri "cr" + "lf")
             Do Until parser.EndOfData
@@ -1211,9 +1207,6 @@ NextLine:
     End Function
 
     Private Function Programmazione_715(ByRef PortSerial As System.IO.Ports.SerialPort, ByRef Tempo As Timer, ByVal File As String) As Boolean
-        ' Programmazione
-        Dim strFile As String = File
-
         ' Lunghezza file
         Dim bytes() As Byte = My.Computer.FileSystem.ReadAllBytes(File)
         Dim progress As Integer = 0
@@ -1568,7 +1561,7 @@ EndTx:
     End Sub
 
     Private Sub Form_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PnlIcon.MouseDown, PnlMain.MouseDown, LblTitle.MouseDown, GrbMain.MouseDown, LblNoSwitchOff.MouseDown, TlpBar.MouseDown, PnlBarEmpty.MouseDown, PnlBarFull.MouseDown, LblPercent.MouseDown, LblPercentCopy.MouseDown, LblStatus.MouseDown
-        Dim c As New Control : c = CType(sender, Control)
+        Dim c As Control = CType(sender, Control)
         ' diffPos is the offset from the cursor to the form's top-left corner. For example, a
         ' control at (10,40) clicked at (5,5) gives (-15,-45), so with the cursor at (300,200) the
         ' form moves to (285,155). A click exactly on the form's origin gives Point.Empty, which
