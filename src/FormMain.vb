@@ -1041,12 +1041,12 @@ NextLine:
                 If chars.Length = 0 Then Continue Do
 
                 ' Ricostruisce la ROM
-                If Len(New String(chars)) < 126 Then
+                If chars.Length < 126 Then
                     Do
                         c = chars(cont)
                         str += c
                         cont += 1
-                    Loop Until c = vbLf Or cont >= Len(New String(chars))
+                    Loop Until c = vbLf Or cont >= chars.Length
                     If Not is32bit Then
                         Dim oldAdd As String = Mid(str, 5, 4)
                     Else
@@ -1054,7 +1054,7 @@ NextLine:
                     End If
 
                     ' Progress
-                    progress += Len(New String(chars)) + 2 ' "Cr" + "Lf"
+                    progress += chars.Length + 2 ' "Cr" + "Lf"
                     BarValue(progress)
                     LblMemoryAddress.Text = Math.Round(progress / 1024, 1).ToString("N1").Replace(",", ".") & " di " & Math.Round(programSize / 1024, 1).ToString("N1").Replace(",", ".") & " KB"
 
@@ -1242,7 +1242,7 @@ NextPag:
         ' Codice
         Try
             ' Page pag starts at byte pag * 1024. The last page starts after all the full pages.
-            For c = 0 + pag * pagsize To size + pag * pagsize - 1
+            For c = pag * pagsize To size + pag * pagsize - 1
                 chars += Chr(bytes(c))
                 sum += bytes(c)
             Next
@@ -1670,7 +1670,7 @@ EndTx:
         TlpBar.ColumnStyles(0).SizeType = SizeType.Percent
         TlpBar.ColumnStyles(1).SizeType = SizeType.Percent
         If val >= 0 And val <= 100 Then
-            Dim round As Integer = Math.Round(Math.Round(CDbl(val), 0))
+            Dim round As Integer = Math.Round(val)
             LblPercent.Text = round & strToLang("% Completato")
             TlpBar.ColumnStyles(1).Width = 100 - val
             TlpBar.ColumnStyles(0).Width = val
