@@ -806,7 +806,7 @@ EndFunc:
     ''' <summary>
     ''' Sends "R-NAK" and treats an ASCII NAK (21) reply within 3 ticks of 100 ms as a detected
     ''' bootloader. There are at most three sends while the port is open. Other reply bytes are
-    ''' collected but never decide the result.
+    ''' read but never decide the result.
     ''' </summary>
     Private Function Rilevamento(ByRef PortSerial As System.IO.Ports.SerialPort, ByRef Tempo As Timer) As Boolean
         Dim tentativi As Integer = 0
@@ -817,7 +817,6 @@ EndFunc:
             If PortSerial.BytesToRead > 0 Then Do : PortSerial.ReadByte() : Application.DoEvents() : Loop While PortSerial.BytesToRead
 
             ' Lettura seriale
-            Dim str As String = ""
             If PortSerial.IsOpen Then
 
                 ' Scrittura comando
@@ -835,7 +834,7 @@ EndFunc:
 
                     ' Lettura
                     Do
-                        If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte()) : str += receive
+                        If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte())
 
                         ' Uscita per eccesso di tempo
                         Application.DoEvents()
@@ -881,7 +880,6 @@ EndFunc:
             If PortSerial.BytesToRead > 0 Then Do : PortSerial.ReadByte() : Application.DoEvents() : Loop While PortSerial.BytesToRead
 
             ' Lettura seriale
-            Dim str As String = ""
             If PortSerial.IsOpen Then
 
                 ' Scrittura comando
@@ -899,7 +897,7 @@ EndFunc:
 
                     ' Lettura
                     Do
-                        If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte()) : str += receive
+                        If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte())
 
                         ' Uscita per eccesso di tempo
                         Application.DoEvents()
@@ -948,7 +946,6 @@ EndFunc:
             If PortSerial.BytesToRead > 0 Then Do : PortSerial.ReadByte() : Application.DoEvents() : Loop While PortSerial.BytesToRead
 
             ' Lettura seriale
-            Dim str As String = ""
             If PortSerial.IsOpen Then
 
                 ' Scrittura comando
@@ -966,7 +963,7 @@ EndFunc:
 
                     ' Lettura
                     Do
-                        If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte()) : str += receive
+                        If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte())
 
                         ' Uscita per eccesso di tempo
                         Application.DoEvents()
@@ -1431,7 +1428,6 @@ EndTx:
                 If PortSerial.BytesToRead > 0 Then Do : PortSerial.ReadByte() : Application.DoEvents() : Loop While PortSerial.BytesToRead
 
                 ' Lettura seriale
-                Dim str As String = ""
                 If PortSerial.IsOpen Then
 
                     ' Scrittura comando
@@ -1449,7 +1445,7 @@ EndTx:
 
                         ' Lettura
                         Do
-                            If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte()) : str += receive
+                            If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte())
 
                             ' Uscita per eccesso di tempo
                             Application.DoEvents()
@@ -1497,7 +1493,6 @@ EndTx:
             If PortSerial.BytesToRead > 0 Then Do : PortSerial.ReadByte() : Application.DoEvents() : Loop While PortSerial.BytesToRead
 
             ' Lettura seriale
-            Dim str As String = ""
             If PortSerial.IsOpen Then
 
                 ' Scrittura comando
@@ -1515,7 +1510,7 @@ EndTx:
 
                     ' Lettura
                     Do
-                        If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte()) : str += receive
+                        If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte())
 
                         ' Uscita per eccesso di tempo
                         Application.DoEvents()
