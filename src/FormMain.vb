@@ -1100,16 +1100,15 @@ NextLine:
                                 While PortSerial.BytesToRead = 0 And timeoutComPort > 0 : Application.DoEvents() : End While
 
                                 ' Timer
-                                Dim contTry = 0
                                 Dim receive As Char
                                 Do
                                     ' Up to three reply bytes are read, but only the first one is
                                     ' judged below.
-                                    If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte()) : Str_ok += receive : contTry += 1
+                                    If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte()) : Str_ok += receive
 
                                     ' Uscita per eccesso di tempo
                                     Application.DoEvents()
-                                Loop Until contTry >= 3 Or timeoutComPort <= 0
+                                Loop Until Str_ok.Length >= 3 Or timeoutComPort <= 0
 
                                 ' Cancella port buffer
                                 If PortSerial.BytesToRead Then Do : PortSerial.ReadByte() : Application.DoEvents() : Loop While PortSerial.BytesToRead
@@ -1303,14 +1302,13 @@ NextPag:
                     timeoutComPort = 5
                     Tempo.Interval = 100 : Tempo.Start()
 
-                    Dim contTry As Byte = 0
                     Dim receive As Char
                     Do
-                        If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte()) : Str_ok += receive : contTry += 1
+                        If PortSerial.BytesToRead Then receive = Chr(PortSerial.ReadByte()) : Str_ok += receive
 
                         ' Uscita per eccesso di tempo
                         Application.DoEvents()
-                    Loop Until contTry > 0 Or timeoutComPort <= 0
+                    Loop Until Str_ok.Length > 0 Or timeoutComPort <= 0
 
                     ' Cancella port buffer
                     If PortSerial.BytesToRead Then Do : PortSerial.ReadByte() : Application.DoEvents() : Loop While PortSerial.BytesToRead
