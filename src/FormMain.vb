@@ -1012,10 +1012,10 @@ EndFunc:
 
 
         ' Istruzioni Standard e 32 bit High speed
-        Dim baud As Byte
+        Dim replyTimeout As Byte
         ' The per-line reply timeout in Timer1 ticks of 100 ms is about 0.5 s at 9600 baud and
         ' about 0.2 s at any other rate. The baud rate is the one left on the port by Connected.
-        If PortSerial.BaudRate = 9600 Then baud = 5 Else baud = 2
+        If PortSerial.BaudRate = 9600 Then replyTimeout = 5 Else replyTimeout = 2
 
         ' Lunghezza file
         Dim content = My.Computer.FileSystem.ReadAllText(File)
@@ -1094,7 +1094,7 @@ NextLine:
                                 PortSerial.Write(str)
 
                                 ' Timer
-                                timeoutComPort = baud : Tempo.Interval = 100 : Tempo.Start()
+                                timeoutComPort = replyTimeout : Tempo.Interval = 100 : Tempo.Start()
 
                                 ' Attende i dati ed esce quando sono riempiti i buffer
                                 While PortSerial.BytesToRead = 0 And timeoutComPort > 0 : Application.DoEvents() : End While
