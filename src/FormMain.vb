@@ -1218,15 +1218,15 @@ NextLine:
         LblMemoryAddress.Text = "0.0 di " & Math.Round(programSize / 1024, 1).ToString("N1").Replace(",", ".") & " KB"
 
         ' Lunghezza seriale
-        Dim pag As Byte = 0, pagsize As Integer = 1024, fullpags As Boolean
+        Dim pag As Byte = 0, pagsize As Integer = 1024, lastPage As Boolean
         ' With a single page, the first and only packet is already the last-page command.
-        If pages > 1 Then fullpags = False Else fullpags = True
+        If pages > 1 Then lastPage = False Else lastPage = True
 
         ' Prossimo pacchetto
 NextPag:
         Dim str As String = Nothing, chars As String = Nothing, sum As Integer = 0
         Dim size As Integer
-        If Not fullpags Then
+        If Not lastPage Then
             size = pagsize
         Else
             size = ultimapag
@@ -1255,7 +1255,7 @@ NextPag:
 
         ' Checksum e conversione
         If Not verify Then
-            If Not fullpags Then
+            If Not lastPage Then
                 ' Packet layout is a three-letter command, the page number as one character, ":",
                 ' checksum high, checksum low, "=", then the raw page bytes. PRG/VER carry a full
                 ' page and PLB/VLB the last one. The port encoding set in Init_Porta is what turns
@@ -1265,7 +1265,7 @@ NextPag:
                 str = "PLB" & Chr(pag) & ":" & Chr(high) & Chr(low) & "=" & chars
             End If
         Else
-            If Not fullpags Then
+            If Not lastPage Then
                 str = "VER" & Chr(pag) & ":" & Chr(high) & Chr(low) & "=" & chars
             Else
                 str = "VLB" & Chr(pag) & ":" & Chr(high) & Chr(low) & "=" & chars
@@ -1352,8 +1352,8 @@ NextPag:
                             pag += 1 : If pag < pages - 1 Then GoTo NextPag
                             ' This jumps to the end of the Try, so the Exit Do below runs and the
                             ' function returns True.
-                            If fullpags Then GoTo EndTx
-                            fullpags = True
+                            If lastPage Then GoTo EndTx
+                            lastPage = True
                             GoTo NextPag
 
                         Else
